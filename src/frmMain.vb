@@ -366,7 +366,7 @@ Public Class frmMain
                         ' deleted rows, so the child and party loops later never insert them.
                         For iCount As Integer = .Rows.Count - 1 To 0 Step -1
                             If .Rows(iCount).RowState <> DataRowState.Deleted Then
-                                If .Rows(iCount)("FileID") = iFileID Then
+                                If .Rows(iCount)("FileID") = iFileID AndAlso Not .Rows(iCount)("FileConverted") Then
                                     .Rows(iCount).Delete()
                                 End If
                             End If
@@ -375,7 +375,7 @@ Public Class frmMain
                     With ImportDs.Tables("tblParties")
                         For iCount As Integer = .Rows.Count - 1 To 0 Step -1
                             If .Rows(iCount).RowState <> DataRowState.Deleted Then
-                                If .Rows(iCount)("FileID") = iFileID Then
+                                If .Rows(iCount)("FileID") = iFileID AndAlso Not .Rows(iCount)("FileConverted") Then
                                     .Rows(iCount).Delete()
                                 End If
                             End If
@@ -442,6 +442,9 @@ Public Class frmMain
                         Dim FileIDNew As Integer = .ExecuteScalar()
                         lg(FileName & " added (" & FileIDNew & ")")
                         FilesImported += 1
+                        ' The added file joins MainDs, so a later import file finds its name taken.
+                        MainDs.Tables("tblFiles").ImportRow(iFileRow)
+                        MainDs.Tables("tblFiles").Rows(MainDs.Tables("tblFiles").Rows.Count - 1)("FileName") = FileName
                         'update children and parties w/ new file id
 
                         For Each FileChildRow As DataRow In ImportDs.Tables("tblChildren").Select("FileID=" & iFileID & " AND FileConverted=False")
@@ -473,6 +476,13 @@ Public Class frmMain
             Catch ex As Exception
                 ' An error skips only the current file. The run carries on with the next one.
                 MsgBox("There was an error importing the file: '" & FileName & "'. The import process will continue but this file will be skipped." & vbNewLine & vbNewLine & "Error: " & ex.Message)
+                ' Its children and parties still carry its import FileID, so they are skipped too.
+                For Each FailedRow As DataRow In ImportDs.Tables("tblChildren").Select("FileID=" & iFileID & " AND FileConverted=False")
+                    FailedRow.Delete()
+                Next
+                For Each FailedRow As DataRow In ImportDs.Tables("tblParties").Select("FileID=" & iFileID & " AND FileConverted=False")
+                    FailedRow.Delete()
+                Next
             End Try
 
             ' Files may push the bar up to 90, leaving 95 and 100 as the caps for children and
@@ -689,8 +699,14 @@ Public Class frmMain
     ''' </summary>
     Private Sub btnGo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGo.Click
         btnGo.Enabled = False
-        CombineData()
-        btnGo.Enabled = True
+        Try
+            CombineData()
+        Finally
+            ' A failed run still closes its logs and gives the button back.
+            If wriLogFile IsNot Nothing Then wriLogFile.Close()
+            If wriFileCopy IsNot Nothing Then wriFileCopy.Close()
+            btnGo.Enabled = True
+        End Try
     End Sub
 
     Function DbRecordCount(ByVal dbPath As String) As Integer
@@ -706,6 +722,7 @@ Public Class frmMain
             'fails on older db's - return 0
             FileCount = 0
         End Try
+        myConnection.Close()
 
         Return FileCount
     End Function
@@ -759,6 +776,7 @@ Public Class frmMain
 
             If CorrectSection = True Then
                 If aLine.StartsWith(FieldName & "=") Then
+                    sr.Close()
                     Return aLine.Substring(FieldName.Length + 1)
 
                 End If
@@ -766,6 +784,7 @@ Public Class frmMain
 
         End While
 
+        sr.Close()
         sr = Nothing
 
         Return ""

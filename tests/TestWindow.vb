@@ -33,15 +33,15 @@ Module TestWindow
 
     ''' <summary>
     ''' Main: lawyers 1 and John Doe (2); files Smith (court file C1) and Brown. Import: lawyer 1,
-    ''' Jane Roe (2, new) and John Doe (3, same phone); Smith again (C1), Brown under another
-    ''' number, and Green; a child and a party for each.
+    ''' Jane Roe (2, new) and John Doe (3, same phone); Brown under another number, Green, Smith
+    ''' again (C1) under the ID that Brown gets, and a second Green; children and parties.
     ''' </summary>
     Function MakeDatabases(ByRef importDb As String) As String
         importDb = MakeDb(Path.Combine(NewFolder(), "import.mdb"),
             "INSERT INTO tblLawyers (LawyerID, FirstName, LastName, Phone, Firm) VALUES (1, 'No', 'Lawyer', '', ''), (2, 'Jane', 'Roe', '777', 'Roe LLP'), (3, 'John', 'Doe', '555', 'Other');" &
-            "INSERT INTO tblFiles (FileID, FileName, CourtFileNumber, OurFileNumber, Archived) VALUES (1, 'Smith', 'C1', '', 0), (2, 'Brown', '', 'O2', 0), (3, 'Green', '', '', 0);" &
-            "INSERT INTO tblChildren (FileID, LawyerID, FullLegalName) VALUES (1, 2, 'Smith child'), (2, 2, 'Brown child');" &
-            "INSERT INTO tblParties (FileID, LawyerID, FullLegalName, IsApplicant) VALUES (1, 3, 'Smith party', 1), (3, 3, 'Green party', 1), (3, 1, 'Green other', 0);")
+            "INSERT INTO tblFiles (FileID, FileName, CourtFileNumber, OurFileNumber, Archived) VALUES (1, 'Brown', '', 'O2', 0), (2, 'Green', '', '', 0), (3, 'Smith', 'C1', '', 0), (4, 'Green', '', '', 0);" &
+            "INSERT INTO tblChildren (FileID, LawyerID, FullLegalName) VALUES (3, 2, 'Smith child'), (1, 2, 'Brown child');" &
+            "INSERT INTO tblParties (FileID, LawyerID, FullLegalName, IsApplicant) VALUES (3, 3, 'Smith party', 1), (2, 3, 'Green party', 1), (2, 1, 'Green other', 0);")
         Return MakeDb(Path.Combine(NewFolder(), "dmOne.mdb"),
             "INSERT INTO tblLawyers (LawyerID, FirstName, LastName, Phone, Firm) VALUES (1, 'No', 'Lawyer', '', ''), (2, 'John', 'Doe', '555', 'Doe LLP');" &
             "INSERT INTO tblFiles (FileID, FileName, CourtFileNumber, OurFileNumber) VALUES (1, 'Smith', 'C1', ''), (2, 'Brown', '', 'O1');")

@@ -27,7 +27,7 @@ Public Class frmMainTests
 
             Click(Window, "btnBrowseNew", ImportDb)
             Assert.Equal(ImportDb, Find(Of TextBox)(Window, "txtNewDB").Text)
-            Assert.Equal("(3) files", Find(Of Label)(Window, "lblCountNew").Text)
+            Assert.Equal("(4) files", Find(Of Label)(Window, "lblCountNew").Text)
             Assert.True(Find(Of Button)(Window, "btnGo").Enabled)
         End Using
     End Sub
@@ -51,11 +51,11 @@ Public Class frmMainTests
         Dim MainDb As String = MakeDatabases(ImportDb)
         Using Window As frmMain = StartWindow(MainDb)
             Click(Window, "btnBrowseNew", ImportDb)
-            Assert.Equal({"2 client files imported" & vbNewLine & "1 files skipped (because they already existed - docs may have been imported)"}, Click(Window, "btnGo"))
+            Assert.Equal({"3 client files imported" & vbNewLine & "1 files skipped (because they already existed - docs may have been imported)"}, Click(Window, "btnGo"))
         End Using
 
         Assert.Equal({"1 No", "2 John", "3 Jane"}, Rows(MainDb, "SELECT LawyerID, FirstName FROM tblLawyers"))
-        Assert.Equal({"1 Smith", "2 Brown", "3 Brown_1", "4 Green"}, Rows(MainDb, "SELECT FileID, FileName FROM tblFiles"))
+        Assert.Equal({"1 Smith", "2 Brown", "3 Brown_1", "4 Green", "5 Green_1"}, Rows(MainDb, "SELECT FileID, FileName FROM tblFiles"))
         ' Jane Roe was import lawyer 2 and became 3; John Doe, import lawyer 3, is main lawyer 2.
         Assert.Equal({"Brown child 3 3"}, Rows(MainDb, "SELECT FullLegalName, FileID, LawyerID FROM tblChildren"))
         Assert.Equal({"Green party 4 2 True", "Green other 4 1 False"}, Rows(MainDb, "SELECT FullLegalName, FileID, LawyerID, IsApplicant FROM tblParties"))
@@ -68,7 +68,8 @@ Public Class frmMainTests
 
     <Fact>
     Public Sub Import_AFileThatFailsIsReportedAndSkippedAndTheRunGoesOn()
-        ImportDb = MakeDb(Path.Combine(NewFolder(), "import.mdb"), "INSERT INTO tblFiles (FileName, Archived) VALUES ('Bad', 0), ('Good', 0);")
+        ImportDb = MakeDb(Path.Combine(NewFolder(), "import.mdb"), "INSERT INTO tblFiles (FileName, Archived) VALUES ('Bad', 0), ('Good', 0);" &
+            "INSERT INTO tblChildren (FileID, FullLegalName) VALUES (1, 'Bad child'), (2, 'Good child'); INSERT INTO tblParties (FileID, FullLegalName) VALUES (1, 'Bad party');")
         Dim MainDb As String = MakeDb(Path.Combine(NewFolder(), "dmOne.mdb"), "CREATE TRIGGER Refuse BEFORE INSERT ON tblFiles WHEN NEW.FileName = 'Bad' BEGIN SELECT RAISE(ABORT, 'refused'); END;")
         Using Window As frmMain = StartWindow(MainDb)
             Click(Window, "btnBrowseNew", ImportDb)
@@ -77,6 +78,9 @@ Public Class frmMainTests
             Assert.Equal("1 client files imported", Messages(1))
         End Using
         Assert.Equal({"Good"}, Rows(MainDb, "SELECT FileName FROM tblFiles"))
+        ' Good took main ID 1, the ID that Bad had in the import.
+        Assert.Equal({"Good child 1"}, Rows(MainDb, "SELECT FullLegalName, FileID FROM tblChildren"))
+        Assert.Empty(Rows(MainDb, "SELECT * FROM tblParties"))
     End Sub
 
     <Fact>
