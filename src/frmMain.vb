@@ -452,9 +452,9 @@ Public Class frmMain
                             FileChildRow("FileConverted") = True
                         Next
 
-                        For Each LawyerPartiesRow As DataRow In ImportDs.Tables("tblParties").Select("FileID=" & iFileID & " AND FileConverted=False")
-                            LawyerPartiesRow("FileID") = FileIDNew
-                            LawyerPartiesRow("FileConverted") = True
+                        For Each FilePartiesRow As DataRow In ImportDs.Tables("tblParties").Select("FileID=" & iFileID & " AND FileConverted=False")
+                            FilePartiesRow("FileID") = FileIDNew
+                            FilePartiesRow("FileConverted") = True
                         Next
 
                         ImportDs.AcceptChanges()
