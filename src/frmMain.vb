@@ -95,7 +95,7 @@ Public Class frmMain
         lblProgress.Visible = True
 
         ' Each run gets its own timestamped folder for its backups and logs.
-        Dim myDirFormat As Object = Now.ToString("yyyy_M_d_h_m_s")
+        Dim myDirFormat As String = Now.ToString("yyyy_M_d_h_m_s")
         myPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "CalveRa\Data\" & myDirFormat)
         If Not Directory.Exists(myPath) Then
             Directory.CreateDirectory(myPath)
